@@ -34,8 +34,8 @@ Partial Public Class ChkCDUmu
 
         ' Only the Kei connection runs the check. Tables of the common database are reached
         ' through names qualified with InitialDatabaseCom.
-        f_clsConKei = New DataConnection(ELREZOConnectionInfo.ConnectionStringKei)
-        f_clsConCom = New DataConnection(ELREZOConnectionInfo.ConnectionStringCom)
+        f_clsConKei = New DataConnection(CKRConnectionInfo.ConnectionStringKei)
+        f_clsConCom = New DataConnection(CKRConnectionInfo.ConnectionStringCom)
 
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
         OwnerWindow = sOwnerWindow
@@ -58,7 +58,7 @@ Partial Public Class ChkCDUmu
             ' finished list.
             xdgdMain.DataSource = m_pGrdData
         Catch ex As Exception
-            ElrezoMessage.ShowErrorMessage(ex, "")
+            CkrMessage.ShowErrorMessage(ex, "")
             Me.Close()
         End Try
 
@@ -237,11 +237,11 @@ Partial Public Class ChkCDUmu
             .AppendLine("  LEFT JOIN ( SELECT KF10.内部科目コード FROM KF10 ) AS C ON C.内部科目コード = #HYOJI.未成工事内訳 ")
             ' KF22 and KF23 live in the common database, which is why the names are qualified on
             ' this connection.
-            .AppendLine(String.Format(" LEFT JOIN ( SELECT {0}.dbo.KF22.工事コード FROM ", ELREZOConnectionInfo.InitialDatabaseCom))
-            .AppendLine(String.Format("      {0}.dbo.KF22 ) AS D ON D.工事コード = #HYOJI.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
-            .AppendLine(String.Format(" LEFT JOIN ( SELECT {0}.dbo.KF23.工事コード, ", ELREZOConnectionInfo.InitialDatabaseCom))
-            .AppendLine(String.Format("      {0}.dbo.KF23.工種コード FROM ", ELREZOConnectionInfo.InitialDatabaseCom))
-            .AppendLine(String.Format("      {0}.dbo.KF23 ) AS E ", ELREZOConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format(" LEFT JOIN ( SELECT {0}.dbo.KF22.工事コード FROM ", CKRConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format("      {0}.dbo.KF22 ) AS D ON D.工事コード = #HYOJI.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format(" LEFT JOIN ( SELECT {0}.dbo.KF23.工事コード, ", CKRConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format("      {0}.dbo.KF23.工種コード FROM ", CKRConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format("      {0}.dbo.KF23 ) AS E ", CKRConnectionInfo.InitialDatabaseCom))
             .AppendLine("       ON E.工事コード = #HYOJI.工事コード AND E.工種コード = #HYOJI.工種コード ")
         End With
 
@@ -300,11 +300,11 @@ Partial Public Class ChkCDUmu
             .AppendLine("  LEFT JOIN ( SELECT KF12.内部科目コード , KF12.補助コード FROM KF12 ) AS B ")
             .AppendLine("       ON B.内部科目コード = #HYOJI.科目コード AND B.補助コード = #HYOJI.補助コード ")
             .AppendLine("  LEFT JOIN ( SELECT KF10.内部科目コード FROM KF10 ) AS C ON C.内部科目コード = #HYOJI.未成工事内訳 ")
-            .AppendLine(String.Format(" LEFT JOIN ( SELECT {0}.dbo.KF22.工事コード FROM ", ELREZOConnectionInfo.InitialDatabaseCom))
-            .AppendLine(String.Format("      {0}.dbo.KF22 ) AS D ON D.工事コード = #HYOJI.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
-            .AppendLine(String.Format(" LEFT JOIN ( SELECT {0}.dbo.KF23.工事コード,  ", ELREZOConnectionInfo.InitialDatabaseCom))
-            .AppendLine(String.Format("      {0}.dbo.KF23.工種コード FROM ", ELREZOConnectionInfo.InitialDatabaseCom))
-            .AppendLine(String.Format("      {0}.dbo.KF23 ) AS E ", ELREZOConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format(" LEFT JOIN ( SELECT {0}.dbo.KF22.工事コード FROM ", CKRConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format("      {0}.dbo.KF22 ) AS D ON D.工事コード = #HYOJI.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format(" LEFT JOIN ( SELECT {0}.dbo.KF23.工事コード,  ", CKRConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format("      {0}.dbo.KF23.工種コード FROM ", CKRConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format("      {0}.dbo.KF23 ) AS E ", CKRConnectionInfo.InitialDatabaseCom))
             .AppendLine("       ON E.工事コード = #HYOJI.工事コード AND E.工種コード = #HYOJI.工種コード ")
         End With
 
@@ -339,21 +339,21 @@ Partial Public Class ChkCDUmu
             Dim c76 As DataRow
             For Each c76 In Tbl.Rows
                 Dim clsTmpHyoji As clsHYOJI = New clsHYOJI
-                clsTmpHyoji.lDenpYmd = ElrezoFunc.CnvCInt(c76.Item("伝票日付"), 0)
-                clsTmpHyoji.sDataKbn = ElrezoFunc.CnvCInt(c76.Item("データ区分"), 0)
-                clsTmpHyoji.sNaiKmkCd = ElrezoFunc.CnvCInt(c76.Item("科目コード"), 0)
+                clsTmpHyoji.lDenpYmd = CkrFunc.CnvCInt(c76.Item("伝票日付"), 0)
+                clsTmpHyoji.sDataKbn = CkrFunc.CnvCInt(c76.Item("データ区分"), 0)
+                clsTmpHyoji.sNaiKmkCd = CkrFunc.CnvCInt(c76.Item("科目コード"), 0)
                 ' NULL check columns become 0 here, so from this point 0 means "not found". A
                 ' master code of 0 would read as missing.
-                clsTmpHyoji.sChkNaiKmk = ElrezoFunc.CnvCInt(c76.Item("チェック科目コード"), 0)
-                clsTmpHyoji.sHojyoCd = ElrezoFunc.CnvCInt(c76.Item("補助コード"), 0)
-                clsTmpHyoji.sChkHojyo = ElrezoFunc.CnvCInt(c76.Item("チェック補助コード"), 0)
-                clsTmpHyoji.sMiseKoji = ElrezoFunc.CnvCInt(c76.Item("未成工事内訳"), 0)
-                clsTmpHyoji.sChkMisei = ElrezoFunc.CnvCInt(c76.Item("チェック未成内訳"), 0)
-                clsTmpHyoji.lKojiCd = ElrezoFunc.CnvCInt(c76.Item("工事コード"), 0)
-                clsTmpHyoji.lChkKoji = ElrezoFunc.CnvCInt(c76.Item("チェック工事コード"), 0)
-                clsTmpHyoji.sKoshuCd = ElrezoFunc.CnvCInt(c76.Item("工種コード"), 0)
-                clsTmpHyoji.sChkKshu = ElrezoFunc.CnvCInt(c76.Item("チェック工種コード"), 0)
-                clsTmpHyoji.lDenpNo = ElrezoFunc.CnvCInt(c76.Item("伝票No"), 0)
+                clsTmpHyoji.sChkNaiKmk = CkrFunc.CnvCInt(c76.Item("チェック科目コード"), 0)
+                clsTmpHyoji.sHojyoCd = CkrFunc.CnvCInt(c76.Item("補助コード"), 0)
+                clsTmpHyoji.sChkHojyo = CkrFunc.CnvCInt(c76.Item("チェック補助コード"), 0)
+                clsTmpHyoji.sMiseKoji = CkrFunc.CnvCInt(c76.Item("未成工事内訳"), 0)
+                clsTmpHyoji.sChkMisei = CkrFunc.CnvCInt(c76.Item("チェック未成内訳"), 0)
+                clsTmpHyoji.lKojiCd = CkrFunc.CnvCInt(c76.Item("工事コード"), 0)
+                clsTmpHyoji.lChkKoji = CkrFunc.CnvCInt(c76.Item("チェック工事コード"), 0)
+                clsTmpHyoji.sKoshuCd = CkrFunc.CnvCInt(c76.Item("工種コード"), 0)
+                clsTmpHyoji.sChkKshu = CkrFunc.CnvCInt(c76.Item("チェック工種コード"), 0)
+                clsTmpHyoji.lDenpNo = CkrFunc.CnvCInt(c76.Item("伝票No"), 0)
                 m_pHyoji.Add(clsTmpHyoji)
             Next
 
@@ -483,7 +483,7 @@ Partial Public Class ChkCDUmu
             Return False
         End If
         For Each rowKbnNm In tblKbnNm.Rows
-            pKbnNm = ElrezoFunc.CnvCStr(rowKbnNm.Item("システム区分略称"), "")
+            pKbnNm = CkrFunc.CnvCStr(rowKbnNm.Item("システム区分略称"), "")
         Next
 
         Return True
@@ -513,7 +513,7 @@ Partial Public Class ChkCDUmu
             Return False
         End If
         For Each rowKmkCd In tblKmkCd.Rows
-            sGaiKmkCd = ElrezoFunc.CnvCInt(rowKmkCd.Item("科目コード"), 0)
+            sGaiKmkCd = CkrFunc.CnvCInt(rowKmkCd.Item("科目コード"), 0)
         Next
 
         Return True

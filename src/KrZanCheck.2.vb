@@ -38,7 +38,7 @@ Partial Public Class KrZanCheck
                     .AppendLine("SELECT ")
                     ' Only KF22 is qualified with InitialDatabaseCom. KF80, KF10 and #MOT resolve
                     ' in the connection's current database.
-                    .AppendLine(String.Format(" {0}.dbo.KF22.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format(" {0}.dbo.KF22.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
                     ' 完成高 is 貸方 - 借方 + 消費税 over 区分 9 slips, with each side taken as 0 when absent.
                     ' Example: 5,000,000 - 200,000 + 480,000 = 5,280,000.
                     .AppendLine(", (ISNULL(URI.貸方, 0) - ISNULL(URI.借方, 0) + ISNULL(URI.消費税, 0)) AS 完成高 ")
@@ -66,7 +66,7 @@ Partial Public Class KrZanCheck
                     .AppendLine(", TOR.月17 ")
                     .AppendLine(", TOR.月18 ")
                     .AppendLine(", TOR.月19 ")
-                    .AppendLine(String.Format(" FROM {0}.dbo.KF22 ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format(" FROM {0}.dbo.KF22 ", CKRConnectionInfo.InitialDatabaseCom))
                     '過去伝票の取得
                     .AppendLine("LEFT JOIN ( ")
                     .AppendLine("  SELECT ")
@@ -81,7 +81,7 @@ Partial Public Class KrZanCheck
                     .AppendLine("  WHERE KF10.工事要素区分 IN(7) ")
                     .AppendLine("  GROUP BY ")
                     .AppendLine("  KF80.工事コード ")
-                    .AppendLine(String.Format(") AS MAE ON MAE.工事コード = {0}.dbo.KF22.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format(") AS MAE ON MAE.工事コード = {0}.dbo.KF22.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
                     '入金伝票の取得
                     .AppendLine("LEFT JOIN ( ")
                     .AppendLine("  SELECT ")
@@ -94,7 +94,7 @@ Partial Public Class KrZanCheck
                     .AppendLine("  WHERE KF10.工事要素区分 IN(8) ")
                     .AppendLine("  GROUP BY ")
                     .AppendLine("  KF80.工事コード ")
-                    .AppendLine(String.Format(") AS NYU ON NYU.工事コード = {0}.dbo.KF22.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format(") AS NYU ON NYU.工事コード = {0}.dbo.KF22.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
                     '売上伝票の取得
                     .AppendLine("LEFT JOIN ( ")
                     .AppendLine("  SELECT ")
@@ -107,7 +107,7 @@ Partial Public Class KrZanCheck
                     .AppendLine("  WHERE KF10.工事要素区分 IN(9) ")
                     .AppendLine("  GROUP BY ")
                     .AppendLine("  KF80.工事コード ")
-                    .AppendLine(String.Format(") AS URI ON URI.工事コード = {0}.dbo.KF22.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format(") AS URI ON URI.工事コード = {0}.dbo.KF22.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
                     '作成したデータテーブルから月別データ集計のSQL文生成
                     .AppendLine("LEFT JOIN ( ")
                     .AppendLine("  SELECT ")
@@ -148,9 +148,9 @@ Partial Public Class KrZanCheck
                     .AppendLine("  OR (KF10.工事要素区分 IN(7) AND KF10A.工事要素区分 IN(9)) ")
                     .AppendLine("  GROUP BY ")
                     .AppendLine("  #MOT.工事コード ")
-                    .AppendLine(String.Format(") AS TOR ON TOR.工事コード = {0}.dbo.KF22.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format(") AS TOR ON TOR.工事コード = {0}.dbo.KF22.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
                     .AppendLine("ORDER BY ")
-                    .AppendLine(String.Format("  {0}.dbo.KF22.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format("  {0}.dbo.KF22.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
                 End With
 
                 '月別データを取得
@@ -160,16 +160,16 @@ Partial Public Class KrZanCheck
                 If dt.Rows.Count <> 0 Then
                     For Each dtR As DataRow In dt.Rows
                         Dim KojNyu As New clsKOJNYU
-                        KojNyu.lKojiCd = ElrezoFunc.CnvCInt(dtR.Item("工事コード"), 0)
+                        KojNyu.lKojiCd = CkrFunc.CnvCInt(dtR.Item("工事コード"), 0)
                         '完成高の取得
-                        KojNyu.dKansei = ElrezoFunc.CnvCDec(dtR.Item("完成高"), 0)
+                        KojNyu.dKansei = CkrFunc.CnvCDec(dtR.Item("完成高"), 0)
 
                         '各月のデータの作成
                         For i As Integer = 0 To 19
                             ' The D2 format must match the column aliases: i = 7 gives "月07" and i
                             ' = 12 gives "月12". The loop bound 19 must match the last alias 月19.
                             sKey = String.Format("月{0:D2}", i)
-                            KojNyu(i) = ElrezoFunc.CnvCDec(dtR.Item(sKey), 0)
+                            KojNyu(i) = CkrFunc.CnvCDec(dtR.Item(sKey), 0)
                         Next
                         ' Rows are appended to the existing list, so m_pKojNyu must be created
                         ' before this call. A Nothing list throws here and the method returns -1.
@@ -179,7 +179,7 @@ Partial Public Class KrZanCheck
 
                 With sbM
                     .AppendLine("SELECT ")
-                    .AppendLine(String.Format(" {0}.dbo.KF22.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format(" {0}.dbo.KF22.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
                     ' 月00 here is the net of the unfinished columns (貸方未成 - 借方未成) over 区分 7 slips
                     ' only. It has no 区分 8 part and no tax.
                     .AppendLine(", (ISNULL(MAE.貸方未成, 0) - ISNULL(MAE.借方未成, 0)) AS 月00 ")
@@ -202,7 +202,7 @@ Partial Public Class KrZanCheck
                     .AppendLine(", TOR.月17 ")
                     .AppendLine(", TOR.月18 ")
                     .AppendLine(", TOR.月19 ")
-                    .AppendLine(String.Format(" FROM {0}.dbo.KF22 ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format(" FROM {0}.dbo.KF22 ", CKRConnectionInfo.InitialDatabaseCom))
                     '過去伝票の取得
                     .AppendLine("LEFT JOIN ( ")
                     .AppendLine("  SELECT ")
@@ -214,7 +214,7 @@ Partial Public Class KrZanCheck
                     .AppendLine("  WHERE KF10.工事要素区分 IN(7) ")
                     .AppendLine("  GROUP BY ")
                     .AppendLine("  KF80.工事コード ")
-                    .AppendLine(String.Format(") AS MAE ON MAE.工事コード = {0}.dbo.KF22.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format(") AS MAE ON MAE.工事コード = {0}.dbo.KF22.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
                     '作成したデータテーブルから月別データ集計のSQL文生成
                     .AppendLine("LEFT JOIN ( ")
                     .AppendLine("  SELECT ")
@@ -250,16 +250,16 @@ Partial Public Class KrZanCheck
                     .AppendLine("  (KF10.工事要素区分 IN(7)) ")
                     .AppendLine("  GROUP BY ")
                     .AppendLine("  #MOT.工事コード ")
-                    .AppendLine(String.Format(") AS TOR ON TOR.工事コード = {0}.dbo.KF22.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format(") AS TOR ON TOR.工事コード = {0}.dbo.KF22.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
                     .AppendLine("ORDER BY ")
-                    .AppendLine(String.Format("  {0}.dbo.KF22.工事コード ", ELREZOConnectionInfo.InitialDatabaseCom))
+                    .AppendLine(String.Format("  {0}.dbo.KF22.工事コード ", CKRConnectionInfo.InitialDatabaseCom))
                 End With
                 '月別データを取得
                 Dim dtM As DataTable = f_clsConKei.GetTableSchema(sbM.ToString(), True)
                 If dtM.Rows.Count <> 0 Then
                     For Each dtRM As DataRow In dtM.Rows
                         Dim KojNyuM As New clsKOJNYU
-                        KojNyuM.lKojiCd = ElrezoFunc.CnvCInt(dtRM.Item("工事コード"), 0)
+                        KojNyuM.lKojiCd = CkrFunc.CnvCInt(dtRM.Item("工事コード"), 0)
                         ' This set has no 完成高 column, so the figure is fixed at 0.
                         KojNyuM.dKansei = 0
                         '各月のデータの作成
@@ -267,7 +267,7 @@ Partial Public Class KrZanCheck
                             sKey = String.Format("月{0:D2}", i)
                             ' The months are written through dKinM here, while the first set
                             ' writes through the default indexer.
-                            KojNyuM.dKinM(i) = ElrezoFunc.CnvCDec(dtRM.Item(sKey), 0)
+                            KojNyuM.dKinM(i) = CkrFunc.CnvCDec(dtRM.Item(sKey), 0)
                         Next
                         ' The same precondition as m_pKojNyu applies: m_pKojNyuM must already
                         ' exist, and rows are appended to it.

@@ -98,19 +98,19 @@ Partial Public Class KrZanCheck
             .AppendLine(" SELECT")
             ' KF22 is qualified with the database named by InitialDatabaseCom. KF10, KF80 and #MOT
             ' are unqualified and resolve in the connection's current database.
-            .AppendLine(String.Format("  {0}.dbo.KF22.業種コード", CKRBASELIBRARY.ELREZOConnectionInfo.InitialDatabaseCom))
-            .AppendLine(String.Format(", {0}.dbo.KF22.工事コード", CKRBASELIBRARY.ELREZOConnectionInfo.InitialDatabaseCom))
-            .AppendLine(String.Format(", {0}.dbo.KF22.略名称", CKRBASELIBRARY.ELREZOConnectionInfo.InitialDatabaseCom))
-            .AppendLine(String.Format(", {0}.dbo.KF22.契約区分", CKRBASELIBRARY.ELREZOConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format("  {0}.dbo.KF22.業種コード", CKRBASELIBRARY.CKRConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format(", {0}.dbo.KF22.工事コード", CKRBASELIBRARY.CKRConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format(", {0}.dbo.KF22.略名称", CKRBASELIBRARY.CKRConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format(", {0}.dbo.KF22.契約区分", CKRBASELIBRARY.CKRConnectionInfo.InitialDatabaseCom))
             ' Renamed to 科目コード so every join below can match on the same column name.
             .AppendLine(", KF10.内部科目コード AS 科目コード")
             .AppendLine(" FROM")
-            .AppendLine(String.Format("{0}.dbo.KF22", CKRBASELIBRARY.ELREZOConnectionInfo.InitialDatabaseCom))
+            .AppendLine(String.Format("{0}.dbo.KF22", CKRBASELIBRARY.CKRConnectionInfo.InitialDatabaseCom))
             .AppendLine(", KF10")
             .AppendLine(" WHERE")
             ' SyoriMon is formatted straight into the SQL text as a number. Only projects whose
             ' 登録月数 is at or below it enter the skeleton, and projects above it get no row at all.
-            .AppendLine(String.Format("{0}.dbo.KF22.登録月数 <= {1}", CKRBASELIBRARY.ELREZOConnectionInfo.InitialDatabaseCom, SyoriMon))
+            .AppendLine(String.Format("{0}.dbo.KF22.登録月数 <= {1}", CKRBASELIBRARY.CKRConnectionInfo.InitialDatabaseCom, SyoriMon))
             ' Only accounts whose 工事入力区分 is 3, 4 or 5 enter the skeleton. Postings to other
             ' accounts are aggregated below but never match a row.
             .AppendLine(" AND KF10.工事入力区分 IN(3, 4, 5)")
@@ -564,8 +564,8 @@ Partial Public Class KrZanCheck
             ' The common database name fills both placeholders, so the table and the column
             ' qualifier refer to the same KF22.
             .AppendLine(String.Format("LEFT JOIN {0}.dbo.KF22 ON {1}.dbo.KF22.工事コード = #KOJKAM.工事コード ", _
-                CKRBASELIBRARY.ELREZOConnectionInfo.InitialDatabaseCom, _
-                CKRBASELIBRARY.ELREZOConnectionInfo.InitialDatabaseCom))
+                CKRBASELIBRARY.CKRConnectionInfo.InitialDatabaseCom, _
+                CKRBASELIBRARY.CKRConnectionInfo.InitialDatabaseCom))
             ' This join supplies the KF10 columns in the outer select list: 外部科目コード, 科目名, 貸借区分,
             ' 工事入力区分 and 工事要素区分. Each skeleton account came from KF10, so a row is found for it.
             .AppendLine("LEFT JOIN KF10 ON KF10.内部科目コード = #KOJKAM.科目コード ")
