@@ -140,9 +140,8 @@ Class ChkLRKingk
         Dim dbl_Sagaku As Decimal
         dt = stDate
 
-        ' The start day is always checked once. The loop then stops as soon as the next day
-        ' reaches edDate, so edDate itself is never checked: 20240301 to 20240303 checks only the
-        ' 1st and 2nd.
+        ' The start day is always checked once. The loop then stops once the next day is past
+        ' edDate, so edDate itself is checked: 20240301 to 20240303 checks the 1st to the 3rd.
         While intJyoken
             'set
             strYmd = dt.ToString("yyyyMMdd")
@@ -191,7 +190,7 @@ Class ChkLRKingk
 
             dt = dt.AddDays(1)
 
-            If dt >= edDate Then
+            If dt > edDate Then
                 intJyoken = 0
             End If
         End While

@@ -499,8 +499,8 @@ Partial Public Class KrZanCheck
 
         With strSQL
             .AppendLine("  SELECT ")
-            .AppendLine("  工事コード ")
-            .AppendLine(", SUM(金額) AS 金額 ")
+            .AppendLine("  SUM(金額) AS 金額 ")
+            .AppendLine(", 工事コード ")
             .AppendLine("  FROM( ")
             .AppendLine("  SELECT ")
             .AppendLine("  #KF76.借方工事コード AS 工事コード ")
@@ -526,7 +526,7 @@ Partial Public Class KrZanCheck
             .AppendLine("  GROUP BY ")
             .AppendLine("  #KF76.貸方工事コード ")
             ' The outer grouping merges both directions into one row; both halves are filtered to
-            ' KojiCode, so the scalar read is that row's total.
+            ' KojiCode, and the total is the first column, the one the scalar read takes.
             .AppendLine("  ) AS TEST ")
             .AppendLine("  GROUP BY 工事コード ")
 
