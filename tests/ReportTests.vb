@@ -55,4 +55,24 @@ Public Class ReportTests
         Assert.Contains(",,完成工事高,1000,,0,1000,", lines)
         Assert.Equal(1, KrZanCheck.f_iRetFlg)
     End Sub
+
+    <Fact>
+    Public Sub XlsPrintMain_RepeatsTheHeaderOnEachPage_AndSkipsARowWhereTheCheckChanges()
+        KrZanCheck.SyoriMon = 0
+        KrZanCheck.f_dtbKF02 = New DataTable
+        KrZanCheck.f_dtbKF02.Columns.Add("会社名")
+        KrZanCheck.f_dtbKF02.Rows.Add("山田建設")
+        KrZanCheck.m_pPrtMeisai.Add(New clsPrtMaisai With {.iKbn = 0, .pCheckKomoku = "a"})
+        For i As Integer = 1 To 45
+            KrZanCheck.m_pPrtMeisai.Add(New clsPrtMaisai With {.iKbn = 1, .pCheckKomoku = "b" & i})
+        Next
+
+        Assert.True(KrZanCheck.XlsPrintMain())
+
+        ' A page holds 40 rows: "a", a skipped row, then b1 to b38; b39 starts page 2.
+        Dim lines As String() = ReportLines()
+        Assert.Equal(48, lines.Length)
+        Assert.Equal({"1,期首残,山田建設", "a,,,,", "b1,,,,"}, lines.Take(3))
+        Assert.Equal({"b38,,,,", "2,期首残,山田建設", "b39,,,,"}, lines.Skip(39).Take(3))
+    End Sub
 End Class
