@@ -43,24 +43,21 @@ Namespace CKRBASELIBRARY
 
     Public Module CkrFunc
         Public Function CnvCInt(ByVal value As Object, ByVal defaultValue As Integer) As Integer
-            Try
-                Return If(value Is Nothing OrElse IsDBNull(value), defaultValue, CInt(value))
-            Catch ex As Exception
-                Return defaultValue
-            End Try
+            Return Cnv(value, defaultValue, Function(v) CInt(v))
         End Function
 
         Public Function CnvCDec(ByVal value As Object, ByVal defaultValue As Decimal) As Decimal
-            Try
-                Return If(value Is Nothing OrElse IsDBNull(value), defaultValue, CDec(value))
-            Catch ex As Exception
-                Return defaultValue
-            End Try
+            Return Cnv(value, defaultValue, Function(v) CDec(v))
         End Function
 
         Public Function CnvCStr(ByVal value As Object, ByVal defaultValue As String) As String
+            Return Cnv(value, defaultValue, Function(v) CStr(v))
+        End Function
+
+        ' The converted value, or the default for Nothing, DBNull or a value that doesn't convert.
+        Private Function Cnv(Of T)(ByVal value As Object, ByVal defaultValue As T, ByVal convert As Func(Of Object, T)) As T
             Try
-                Return If(value Is Nothing OrElse IsDBNull(value), defaultValue, CStr(value))
+                Return If(value Is Nothing OrElse IsDBNull(value), defaultValue, convert(value))
             Catch ex As Exception
                 Return defaultValue
             End Try
