@@ -43,8 +43,7 @@ Partial Public Class ChkCDUmu
 
         f_ErrUm2 = 0
         ' The whole check runs before the window is shown. 1 means entries were listed, 2 means
-        ' nothing to list or an account-code lookup failed, and -1 means an exception. Any result
-        ' other than 1 closes the window.
+        ' nothing to list, and -1 means an exception. Any result other than 1 closes the window.
         If MergeKF76() <> 1 Then
             Me.Close()
         End If
@@ -375,7 +374,7 @@ Partial Public Class ChkCDUmu
                 If clsHyoji.sNaiKmkCd <> 0 And clsHyoji.sChkNaiKmk = 0 OrElse (clsHyoji.sNaiKmkCd <> 0 And clsHyoji.sChkNaiKmk <> 0 And clsHyoji.sHojyoCd <> 0 And clsHyoji.sChkHojyo = 0) Then
                     clsGrdDatas.sNaiKmkCd = String.Format("{0:D4}", clsHyoji.sNaiKmkCd)
                     intGaiKmkCd = 0
-                    If Not GetGaiKmkCd(clsHyoji.sNaiKmkCd, intGaiKmkCd) Then Return 2
+                    Call GetGaiKmkCd(clsHyoji.sNaiKmkCd, intGaiKmkCd)
                     clsGrdDatas.sKmkCd = String.Format("{0:D4}", intGaiKmkCd)
                 Else
                     clsGrdDatas.sKmkCd = ""
@@ -390,7 +389,7 @@ Partial Public Class ChkCDUmu
                 If clsHyoji.sMiseKoji <> 0 And clsHyoji.sChkMisei = 0 Then
                     clsGrdDatas.sNaiMiseKoji = String.Format("{0:D4}", clsHyoji.sMiseKoji)
                     intGaiKmkCd = 0
-                    If Not GetGaiKmkCd(clsHyoji.sMiseKoji, intGaiKmkCd) Then Return 2
+                    Call GetGaiKmkCd(clsHyoji.sMiseKoji, intGaiKmkCd)
                     clsGrdDatas.sMiseKoji = String.Format("{0:D4}", intGaiKmkCd)
                 Else
                     clsGrdDatas.sNaiMiseKoji = ""

@@ -120,12 +120,12 @@ Class ChkLRKingk
         Dim iYear As Integer = (lStYmd \ 10000)
         ' Splits a yyyymmdd integer: 20240315 gives 2024, 3 and 15. An impossible date makes the
         ' Date constructor throw.
-        Dim iMonth As Integer = lStYmd Mod 10000 \ 100
+        Dim iMonth As Integer = (lStYmd Mod 10000) \ 100
         Dim iDay As Integer = lStYmd Mod 100
         Dim stDate As New Date(iYear, iMonth, iDay)
 
         iYear = (lEdYmd \ 10000)
-        iMonth = lEdYmd Mod 10000 \ 100
+        iMonth = (lEdYmd Mod 10000) \ 100
         iDay = lEdYmd Mod 100
         edDate = New Date(iYear, iMonth, iDay)
 
@@ -159,7 +159,7 @@ Class ChkLRKingk
                 Dim Data = New clsLRKinGrdData()           'バインディングデータ
 
                 ''伝票日付
-                iMonth = intSonojiYmd Mod 10000 \ 100
+                iMonth = (intSonojiYmd Mod 10000) \ 100
                 iDay = intSonojiYmd Mod 100
                 ' The label has no year and no zero padding: 20240305 shows as "3/5", so a period
                 ' that spans a year can repeat a label.
