@@ -98,7 +98,7 @@ Partial Public Class KrZanCheck
 
             pPrtMeisai.pCheckKomoku = "◆　工事未収入金チェック"
 
-            If curZanG(0) = curZanG(1) Then '不要メッセージ帳票には出さない
+            If curZanG(0) = curZanG(1) - (curMSyu + curZei) Then '不要メッセージ帳票には出さない
                 pPrtMeisai.pKekka = "○"
                 pPrtMeisai.pName1 = "" : pPrtMeisai.dKin1 = 0 : pPrtMeisai.sKin1 = ""
                 pPrtMeisai.pName2 = "" : pPrtMeisai.dKin2 = 0 : pPrtMeisai.sKin2 = ""

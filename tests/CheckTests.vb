@@ -116,9 +116,13 @@ Public Class CheckTests
         AddZan(1210, "未成工事未収入金", 4, 80, 0)
         Passes(AddressOf KrZanCheck.CheckF, "◆　工事未収入金チェック")
 
+        ' Side-business receipts of 50 and tax of 5 lower the expected credit to 445.
+        KrZanCheck.m_pKojList.Add(New clsKOJLIST With {.lKojiCd = 2001, .dKanUke = 50, .dKanZei = 5})
+        KrZanCheck.m_pZan(0).dKam = 445
+        Passes(AddressOf KrZanCheck.CheckF, "◆　工事未収入金チェック")
+
         KrZanCheck.m_pZan(0).dKam = 450
         KrZanCheck.m_pZan(1).dKam = 100
-        KrZanCheck.m_pKojList.Add(New clsKOJLIST With {.lKojiCd = 2001, .dKanUke = 50, .dKanZei = 5})
         Fails(AddressOf KrZanCheck.CheckF,
               "◆　工事未収入金チェック|×|【　科　目　】||【　工　事　】|||",
               "||完成工事未収入金|450||445|5|兼業売上高：50＋5＝55",
