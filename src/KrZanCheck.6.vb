@@ -333,11 +333,11 @@ Partial Public Class KrZanCheck
                 '-----------------------------------------------------------------------
                 If KEiyaku = 0 _
                 Or KojList.dKanUke = 0 Then
-                    ' Zero when there is no contract or no completed receipt; the dKanUke test
+                    ' Zero when there is no contract or no completed receipt; the KEiyaku test
                     ' also keeps the division below from dividing by zero.
                     KojList.dKanJks = 0
                 Else
-                    KojList.dKanJks = YosoP - KEiyaku / KojList.dKanUke
+                    KojList.dKanJks = YosoP * KojList.dKanUke / KEiyaku
                 End If
 
                 '-----------------------------------------------------------------------

@@ -66,6 +66,7 @@ Public Class ProjectTests
     Public Sub MakeKOJLIST_TakesUnfinishedSalesAndProgressFromTheMonthsRate()
         Dim contract As New clsKOJUKE With {.lKojiCd = 1001}
         contract(0) = 1000000
+        contract.dYos(0) = 800000
         KrZanCheck.m_pKojUke.Add(contract)
         AddElement(9, 1, 400000, 0)
         _project(1) = 250
@@ -75,5 +76,7 @@ Public Class ProjectTests
         Assert.Equal(600000D, _project.dMisUke)
         Assert.Equal(150000D, _project.dMisDek)
         Assert.Equal(25D, _project.dMisSinP)
+        ' 400,000 of 1,000,000 received is 40% of the 800,000 expected.
+        Assert.Equal(320000D, _project.dKanJks)
     End Sub
 End Class
