@@ -84,7 +84,7 @@ Partial Public Class KrZanCheck
 
     ''' <summary>
     ''' Runs the balance checks and prints the report. Returns the KF04 or KF02 result when either
-    ''' is not 1, -1 when an early query fails, 0 when a later step fails, and otherwise iRetErr.
+    ''' is not 1, -1 when a step fails or throws, and otherwise iRetErr.
     ''' </summary>
     Public Shared Function ZanCheck(ByVal sOwnerWindow As Window, ByVal sMonNo As Integer, ByVal sFlg As Integer, ByRef iRetErr As Integer) As Integer
 
@@ -170,27 +170,27 @@ Partial Public Class KrZanCheck
 
                 iRet = MakeKOJKAM()
                 If iRet = -1 Then
-                    Return 0
+                    Return -1
                 End If
 
                 iRet = GetKOJLIST()
                 If iRet = -1 Then
-                    Return 0
+                    Return -1
                 End If
 
                 iRet = GetKOJUKE()
                 If iRet = -1 Then
-                    Return 0
+                    Return -1
                 End If
 
                 iRet = GetKOJYOS()
                 If iRet = -1 Then
-                    Return 0
+                    Return -1
                 End If
 
                 iRet = MakeKOJLIST()    '② 最終
                 If iRet <> 1 Then
-                    Return 0
+                    Return -1
                 End If
 
                 '印刷処理 # 2012.11.27 ここから
@@ -218,6 +218,8 @@ Partial Public Class KrZanCheck
             End Try
 
         Catch ex As Exception
+            CKRBASELIBRARY.CkrMessage.ShowErrorMessage(ex)
+            Return -1
         Finally
             ' This runs even when Open failed or a step threw. f_dtbKF02 is disposed here, so
             ' printing must finish before this point.
@@ -231,8 +233,6 @@ Partial Public Class KrZanCheck
 
         End Try
 
-        ' Exceptions are caught without a message; the caller gets iRetErr as it stands at this
-        ' point.
         Return iRetErr
 
     End Function
@@ -286,9 +286,9 @@ Partial Public Class KrZanCheck
 
     Public Shared Function XlsPrintMain() As Boolean
 
-        Try
+        Dim bRet As Boolean = True
 
-            Dim bRet As Boolean = True
+        Try
 
             Try
                 Dim strSaveName As String = STR_SAVE_NAME
@@ -326,7 +326,7 @@ Partial Public Class KrZanCheck
             Return False
         End Try
 
-        Return True
+        Return bRet
 
     End Function
 
