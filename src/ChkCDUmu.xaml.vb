@@ -22,7 +22,7 @@ Partial Public Class ChkCDUmu
     Friend Shared f_clsConKei As DataConnection
     Friend Shared f_clsConCom As DataConnection
     ''' <summary>
-    ''' Stays 0 unless at least one entry is put into the grid.
+    ''' Stays 0 unless at least one entry is put into the grid (1) or the check fails (-1).
     ''' </summary>
     Public f_ErrUm2 As Integer
     Public Shared m_pHyoji As List(Of clsHYOJI)
@@ -414,6 +414,8 @@ Partial Public Class ChkCDUmu
             Next
             Return 1
         Catch ex As Exception
+            CkrMessage.ShowErrorMessage(ex, "")
+            f_ErrUm2 = -1
             Return -1
         Finally
             ' Runs on every return, including 2 and -1. The helpers swallow drop errors, so a
