@@ -358,13 +358,12 @@ Partial Public Class ChkCDUmu
 
             Dim strWork As String
             Dim intGaiKmkCd As Integer
-            Dim iCtr As Integer = 0
             For Each clsHyoji As clsHYOJI In m_pHyoji
                 Dim clsGrdDatas As New clsGrdData
 
                 ' Keeps the last four digits as two zero-padded pairs. For example, 50607 gives
                 ' 05/07.
-                strWork = String.Format("{0:D2}", (((clsHyoji.lDenpYmd \ 100)) Mod 100)) + "/" + String.Format("{0:D2}", ((clsHyoji.lDenpYmd) Mod 100))
+                strWork = String.Format("{0:D2}", (clsHyoji.lDenpYmd \ 100) Mod 100) + "/" + String.Format("{0:D2}", clsHyoji.lDenpYmd Mod 100)
                 clsGrdDatas.lDenpYmd = strWork
                 ' A data kind without a KF06 row shows a blank name instead of stopping the list.
                 If Not GetKbnNm(clsHyoji.sDataKbn, clsGrdDatas.sDataKbn) Then clsGrdDatas.sDataKbn = ""
@@ -409,7 +408,6 @@ Partial Public Class ChkCDUmu
                 End If
                 clsGrdDatas.lDenpNo = String.Format("{0}", clsHyoji.lDenpNo)
                 m_pGrdData.Add(clsGrdDatas)
-                iCtr = iCtr + 1
                 f_ErrUm2 = 1
             Next
             Return 1
@@ -433,9 +431,7 @@ Partial Public Class ChkCDUmu
     Function DropKF76() As Boolean
 
         Dim strSQL As String
-        Dim strWork As String
-        strWork = "DROP TABLE #KF76"
-        strSQL = strWork
+        strSQL = "DROP TABLE #KF76"
 
         Try
             f_clsConKei.ExecuteNonQuery(strSQL)
@@ -449,9 +445,7 @@ Partial Public Class ChkCDUmu
     Function DropHYOJI() As Boolean
 
         Dim strSQL As String
-        Dim strWork As String
-        strWork = "DROP TABLE #HYOJI"
-        strSQL = strWork
+        strSQL = "DROP TABLE #HYOJI"
 
         Try
             f_clsConKei.ExecuteNonQuery(strSQL)

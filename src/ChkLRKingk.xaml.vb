@@ -218,9 +218,6 @@ Class ChkLRKingk
             'OK返信
             GetDspData = 1
         Else
-            Select Case ChkNo
-                Case Else
-            End Select
             ' 2 means every day balanced, and the constructor then closes the window.
             GetDspData = 2
         End If

@@ -291,8 +291,6 @@ Partial Public Class KrZanCheck
         Try
 
             Try
-                Dim strSaveName As String = STR_SAVE_NAME
-
                 If SyoriMon <> 0 Then
                     f_strSyoriYm = String.Format("{0}分", CKRBASELIBRARY.CkrCmnFunc.MakeShoriYmString(SyoriMon, CKRBASELIBRARY.CkrCmnFunc.ENM_MAKESHORIYM_MODE.iYYYYMM_Kanji))
                 Else
@@ -301,7 +299,7 @@ Partial Public Class KrZanCheck
                     f_strSyoriYm = "期首残"
                 End If
 
-                m_objVbrControl = New CKRVBRCONTROL.CkrVbrControl(STR_SAVE_NAME, strSaveName, True)
+                m_objVbrControl = New CKRVBRCONTROL.CkrVbrControl(STR_SAVE_NAME, STR_SAVE_NAME, True)
                 m_objVbrControl.OwnerWindow = Nothing
                 m_objVbrControl.IsPrintMode = IsPrintMode
 
