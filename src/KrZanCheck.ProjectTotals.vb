@@ -136,7 +136,7 @@ Partial Public Class KrZanCheck
         ' query fails, -1 on any exception, or the first check result that is not 1.
         Try
 
-            Dim KEiyaku As Decimal  '契約額
+            Dim Keiyaku As Decimal  '契約額
             Dim YosoP As Decimal    '予想額
             Dim KiykZei As Decimal  '契約税
             Dim KariZei As Decimal  '仮受建設消費税
@@ -147,7 +147,7 @@ Partial Public Class KrZanCheck
             For Each KojList As clsKOJLIST In m_pKojList
 
                 ' These totals are per project, so they are reset before each one.
-                KEiyaku = 0
+                Keiyaku = 0
                 YosoP = 0
                 KiykZei = 0
                 '-----------------------------------------------------------------------
@@ -282,7 +282,7 @@ Partial Public Class KrZanCheck
                         ' no Exit For.
                         For CNT As Integer = 0 To 19
 
-                            KEiyaku += KojUke(CNT)
+                            Keiyaku += KojUke(CNT)
                             KiykZei += KojUke.dZei(CNT)
                             YosoP += KojUke.dYos(CNT)
 
@@ -292,20 +292,20 @@ Partial Public Class KrZanCheck
 
                 Next
 
-                KojList.dKeiyaku = KEiyaku
+                KojList.dKeiyaku = Keiyaku
                 KojList.dKiykZei = KiykZei
 
                 '-----------------------------------------------------------------------
                 '工事マスター未済受額、未済消費税
                 '-----------------------------------------------------------------------
-                If KEiyaku + KiykZei = 0 Then
+                If Keiyaku + KiykZei = 0 Then
                     ' With no contract amount or tax, the unfinished amounts are zero rather than
                     ' the negative of what was completed. Otherwise a contract of 1,000,000 with
                     ' 400,000 completed gives 600,000.
                     KojList.dMisUke = 0
                     KojList.dMisZei = 0
                 Else
-                    KojList.dMisUke = KEiyaku - KojList.dKanUke
+                    KojList.dMisUke = Keiyaku - KojList.dKanUke
                     KojList.dMisZei = KiykZei - KojList.dKanZei
                 End If
 
@@ -331,13 +331,13 @@ Partial Public Class KrZanCheck
                 '-----------------------------------------------------------------------
                 '工事マスター完了実績
                 '-----------------------------------------------------------------------
-                If KEiyaku = 0 _
+                If Keiyaku = 0 _
                 Or KojList.dKanUke = 0 Then
-                    ' Zero when there is no contract or no completed receipt; the KEiyaku test
+                    ' Zero when there is no contract or no completed receipt; the Keiyaku test
                     ' also keeps the division below from dividing by zero.
                     KojList.dKanJks = 0
                 Else
-                    KojList.dKanJks = YosoP * KojList.dKanUke / KEiyaku
+                    KojList.dKanJks = YosoP * KojList.dKanUke / Keiyaku
                 End If
 
                 '-----------------------------------------------------------------------
